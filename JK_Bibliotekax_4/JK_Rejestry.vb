@@ -1,0 +1,42 @@
+Imports Microsoft.Win32
+
+''' <summary>
+''' Parametry programu: rejestrowane z wartością domyślną, trzymane w rejestrze bieżącego użytkownika
+''' pod kluczem programu.
+''' </summary>
+Public Module JK_Rejestry
+
+    Public MyApp_Par_Dodatkowe As New Parametry_Dodatkowe
+
+    Private ReadOnly Klucz As String = "Software\JK\" & Application.ProductName
+
+    ''' <summary>Wartość zapisana w rejestrze, a gdy jej nie ma, domyślna z rejestracji parametru.</summary>
+    Public Function Rejestr_Odczytaj(Nazwa As String, Opcja As Boolean) As Object
+        Using K As RegistryKey = Registry.CurrentUser.OpenSubKey(Klucz)
+            If K IsNot Nothing AndAlso K.GetValue(Nazwa) IsNot Nothing Then Return K.GetValue(Nazwa)
+        End Using
+        Return If(MyApp_Par_Dodatkowe.Lista.FirstOrDefault(Function(p) p.Nazwa = Nazwa)?.Domyslna, "")
+    End Function
+
+    Public Sub Rejestr_Zapisz(Nazwa As String, Wartosc As Object, Opcja As Boolean)
+        Using K As RegistryKey = Registry.CurrentUser.CreateSubKey(Klucz)
+            K.SetValue(Nazwa, Wartosc & "")
+        End Using
+    End Sub
+
+    Public Class Parametr
+        Public Nazwa, Domyslna, Grupa, Opis As String
+        Public Wartosci() As String
+    End Class
+
+    Public Class Parametry_Dodatkowe
+        Public ReadOnly Lista As New List(Of Parametr)
+
+        ''' <summary>Rejestruje parametr; Wartosci, gdy podane, to lista do wyboru w oknie parametrów.</summary>
+        Public Sub AddNew(Nazwa As String, Domyslna As String, Grupa As String, Wartosci() As String, Opis As String)
+            Lista.RemoveAll(Function(p) p.Nazwa = Nazwa)
+            Lista.Add(New Parametr With {.Nazwa = Nazwa, .Domyslna = Domyslna, .Grupa = Grupa, .Wartosci = Wartosci, .Opis = Opis})
+        End Sub
+    End Class
+
+End Module
