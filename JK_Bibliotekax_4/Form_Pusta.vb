@@ -34,6 +34,7 @@ Public Class Form_Opcje
     Inherits Form
 
     Public WithEvents DGV As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .RowHeadersVisible = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
+    Private Wypelnianie As Boolean
 
     Sub New()
         Text = "Parametry"
@@ -43,6 +44,7 @@ Public Class Form_Opcje
         DGV.Columns.Add("Parametr", "Parametr")
         DGV.Columns.Add("Wartosc", "Wartość")
         DGV.Columns(0).ReadOnly = True
+        DGV.Columns(0).FillWeight = 25
         DGV.Columns(1).ReadOnly = True
         Controls.Add(DGV)
     End Sub
@@ -50,14 +52,15 @@ Public Class Form_Opcje
     Protected Overrides Sub OnVisibleChanged(e As EventArgs)
         MyBase.OnVisibleChanged(e)
         If Not Visible Then Exit Sub
+        Wypelnianie = True
         DGV.Rows.Clear()
         For Each P As Parametr In MyApp_Par_Dodatkowe.Lista.OrderBy(Function(x) x.Grupa)
-            Dim Wiersz As New DataGridViewRow
-            Wiersz.CreateCells(DGV, P.Grupa, P.Nazwa, Rejestr_Odczytaj(P.Nazwa, False))
-            If P.Wartosci IsNot Nothing Then Wiersz.Cells(2) = New DataGridViewComboBoxCell With {.DataSource = P.Wartosci, .Value = Wiersz.Cells(2).Value}
-            Wiersz.Cells(2).ToolTipText = P.Opis
-            DGV.Rows.Add(Wiersz)
+            Dim Wartosc As Object = Rejestr_Odczytaj(P.Nazwa, False)
+            Dim i As Integer = DGV.Rows.Add(P.Grupa, P.Nazwa, Wartosc)
+            If P.Wartosci IsNot Nothing Then DGV(2, i) = New DataGridViewComboBoxCell With {.DataSource = P.Wartosci, .Value = Wartosc}
+            DGV(2, i).ToolTipText = P.Opis
         Next
+        Wypelnianie = False
     End Sub
 
     Private Sub DGV_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs) Handles DGV.CurrentCellDirtyStateChanged
@@ -65,6 +68,6 @@ Public Class Form_Opcje
     End Sub
 
     Private Sub DGV_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DGV.CellValueChanged
-        If e.RowIndex >= 0 And e.ColumnIndex = 2 Then Rejestr_Zapisz(DGV(1, e.RowIndex).Value, DGV(2, e.RowIndex).Value, False)
+        If Not Wypelnianie And e.RowIndex >= 0 And e.ColumnIndex = 2 Then Rejestr_Zapisz(DGV(1, e.RowIndex).Value, DGV(2, e.RowIndex).Value, False)
     End Sub
 End Class

@@ -43,8 +43,8 @@ Public Module JK_Struktury
         ''' Rozdziela NIP w postaci z usługi ("PL1234567890", "DE 123456789", "123-456-78-90") na
         ''' przedrostek kraju (pusty, gdy go nie ma) i numer bez spacji i kresek.
         ''' </summary>
-        Public Sub NIP_rozbij_na_NIP_i_kraj(NIP As String)
-            Dim m As Match = Regex.Match((NIP & "").Trim.ToUpper, "^([A-Z]{2})?(.*)$")
+        Public Sub NIP_rozbij_na_NIP_i_kraj(Tekst As String)
+            Dim m As Match = Regex.Match((Tekst & "").Trim.ToUpper, "^([A-Z]{2})?(.*)$")
             Nip_Kraj = m.Groups(1).Value
             Nip = Regex.Replace(m.Groups(2).Value, "[\s-]", "")
         End Sub

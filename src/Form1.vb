@@ -42,6 +42,8 @@ Public Class Form1
         MyApp_Par_Dodatkowe.AddNew("ClientID", "<CLIENT_ID>", "wFLOW", Nothing, Nothing)
         MyApp_Par_Dodatkowe.AddNew("ClientID_Secret", "<CLIENT_SECRET>", "wFLOW", Nothing, Nothing)
         MyApp_Par_Dodatkowe.AddNew("Organizacja", "<ORGANIZACJA>", "wFLOW", Nothing, Nothing)
+        MyApp_Par_Dodatkowe.AddNew("Adres_Token", "https://account.wflow.com/connect/token", "wFLOW", Nothing, Nothing)
+        MyApp_Par_Dodatkowe.AddNew("Adres_API", "https://api.wflow.com/api/", "wFLOW", Nothing, Nothing)
 
 
         MyApp_Par_Dodatkowe.AddNew("Wymagane moduły Optimy <KB;KB+;HA;HA+;KP;KH;KH+>", "KB;KP", "", Nothing, Nothing)

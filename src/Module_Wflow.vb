@@ -250,7 +250,7 @@ Module Module_Wflow
             Dim request As HttpRequestMessage = New HttpRequestMessage()
 
             request.Method = HttpMethod.Post
-            request.RequestUri = New Uri("https://account.wflow.com/connect/token")
+            request.RequestUri = New Uri(Rejestr_Odczytaj("Adres_Token", False).ToString.Trim)
 
             request.Content = New FormUrlEncodedContent(New Dictionary(Of String, String) From {
             {"client_id", _client_id},
@@ -297,7 +297,7 @@ Module Module_Wflow
             ' Both dates are inclusive and sent as yyyy-MM-dd, for example issueDate >=
             ' "2024-01-01" And issueDate <= "2024-01-31". Spaces and quotes are escaped when the
             ' Uri is built.
-            Dim request As HttpWebRequest = HttpWebRequest.Create("https://api.wflow.com/api/" & _Firma & "/documents?query=issueDate >= """ & Format(_Data_Od, "yyyy-MM-dd") & """ And issueDate <= """ & Format(_Data_Do, "yyyy-MM-dd") & """&pageSize=" & _Ile_Dokumentow & "&page=0")
+            Dim request As HttpWebRequest = HttpWebRequest.Create(Rejestr_Odczytaj("Adres_API", False).ToString.Trim & _Firma & "/documents?query=issueDate >= """ & Format(_Data_Od, "yyyy-MM-dd") & """ And issueDate <= """ & Format(_Data_Do, "yyyy-MM-dd") & """&pageSize=" & _Ile_Dokumentow & "&page=0")
 
 
             request.Method = "Get"
@@ -334,7 +334,7 @@ Module Module_Wflow
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
 
-            Dim request As HttpWebRequest = HttpWebRequest.Create("https://api.wflow.com/api/" & _Firma & "/documents/" & _documentId & "")
+            Dim request As HttpWebRequest = HttpWebRequest.Create(Rejestr_Odczytaj("Adres_API", False).ToString.Trim & _Firma & "/documents/" & _documentId & "")
 
 
             request.Method = "Get"
@@ -409,7 +409,7 @@ Module Module_Wflow
 
             ' The success flag is sent as lowercase true or false, and spaces in the message
             ' become "+".
-            Dim request As HttpWebRequest = HttpWebRequest.Create("https://api.wflow.com/api/" & _Firma & "/documents/" & _Identyfikator_Obcy_Dokumentu & "/task/Export/processed?success=" & IIf(_Status_OK, "true", "false") & "&message=" + _Komunikat.Replace(" ", "+"))
+            Dim request As HttpWebRequest = HttpWebRequest.Create(Rejestr_Odczytaj("Adres_API", False).ToString.Trim & _Firma & "/documents/" & _Identyfikator_Obcy_Dokumentu & "/task/Export/processed?success=" & IIf(_Status_OK, "true", "false") & "&message=" + _Komunikat.Replace(" ", "+"))
 
 
             request.Method = "Put"
