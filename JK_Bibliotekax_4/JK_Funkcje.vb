@@ -82,7 +82,7 @@ Namespace JK_Mapowania_FPL
         Private ReadOnly Mapa As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Sub New()
-            For Each Linia As String In IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Mapowania_FPL_Class).Assembly.Location), "Mapowania_FPL.txt"))
+            For Each Linia As String In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mapowania_FPL.txt"))
                 Dim Para() As String = Linia.Split("="c)
                 If Para.Length = 2 Then Mapa(Para(0).Trim) = Para(1).Trim
             Next

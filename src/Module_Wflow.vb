@@ -38,6 +38,8 @@ Module Module_Wflow
     Sub Importuj_Dane()
 
         Module_Form_Status.Form_Status_Dodaj_Opis("Rozpoczynam wczytywanie danych z API...", False, "", False, False)
+        ' Clears documents from any earlier import, so the register holds only this run's results.
+        _Dokumenty = Nothing
         Dim _ClientID As String = Rejestr_Odczytaj("ClientID", False).ToString.Trim
         Dim _ClientID_Secret As String = Rejestr_Odczytaj("ClientID_Secret", False).ToString.Trim
         _Firma = Rejestr_Odczytaj("Organizacja", False).ToString.Trim
@@ -112,8 +114,6 @@ Module Module_Wflow
             End If
         Next
 
-        ' Clears documents from any earlier import, so the register holds only this run's results.
-        _Dokumenty = Nothing
         For Each n As Dokumenty_Class.Dokument_Class In _documents
 
             ' And and Or evaluate both sides, so every listed item must carry invoiceType and

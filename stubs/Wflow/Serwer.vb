@@ -20,9 +20,10 @@ Module Serwer
         ' Własny odbiór HTTP zamiast HttpListener, który odrzuca PUT bez Content-Length, a taki wysyła program.
         Dim Listener As New TcpListener(IPAddress.Loopback, CInt(Argumenty(0)))
         Listener.Start()
+        Console.OutputEncoding = New Text.UTF8Encoding(False)
         Console.WriteLine("wFlow (zastępca) słucha na http://127.0.0.1:" & Argumenty(0) & "/")
         Do
-            Using Klient As TcpClient = Listener.AcceptTcpClient(), Strumien As NetworkStream = Klient.GetStream(), Czytnik As New StreamReader(Strumien, Text.Encoding.ASCII)
+            Using Klient As TcpClient = Listener.AcceptTcpClient(), Strumien As NetworkStream = Klient.GetStream(), Czytnik As New StreamReader(Strumien, Text.Encoding.UTF8)
                 Dim Wiersz() As String = Czytnik.ReadLine().Split(" "c)
                 Dim Naglowki As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                 Dim Linia As String = Czytnik.ReadLine()
