@@ -1,5 +1,5 @@
 ''' <summary>
-''' Formatka bazowa programów: pasek u góry z parametrami, pasek statusu u dołu i okno parametrów.
+''' The base form of the programs: a top strip that opens the parameters window, and a status strip at the bottom.
 ''' </summary>
 Public Class Form_Pusta
     Inherits Form
@@ -27,8 +27,8 @@ Public Class Form_Pusta
 End Class
 
 ''' <summary>
-''' Okno parametrów: każdy parametr zarejestrowany w MyApp_Par_Dodatkowe z bieżącą wartością, według
-''' grup; zmieniona wartość trafia od razu do rejestru.
+''' The parameters window lists each parameter registered in MyApp_Par_Dodatkowe with its current
+''' value, by group. A changed value is stored in the registry at once.
 ''' </summary>
 Public Class Form_Opcje
     Inherits Form

@@ -1,15 +1,15 @@
 ''' <summary>
-''' Funkcje ogólne.
+''' General functions.
 ''' </summary>
 Public Module JK_Funkcje
 
     Private Const Kraje_UE As String = "AUSTRIA AT|BELGIA BE|BUŁGARIA BG|CHORWACJA HR|CYPR CY|CZECHY CZ|DANIA DK|ESTONIA EE|FINLANDIA FI|FRANCJA FR|GRECJA GR|HISZPANIA ES|HOLANDIA NL|IRLANDIA IE|LITWA LT|LUKSEMBURG LU|ŁOTWA LV|MALTA MT|NIEMCY DE|POLSKA PL|PORTUGALIA PT|RUMUNIA RO|SŁOWACJA SK|SŁOWENIA SI|SZWECJA SE|WĘGRY HU|WŁOCHY IT"
 
-    ''' <summary>Pusty znacznik miejsc, na które warto spojrzeć przy śledzeniu programu.</summary>
+    ''' <summary>An empty marker for points worth a look while tracing the program.</summary>
     Public Sub oo()
     End Sub
 
-    ''' <summary>Koduje tekst do zapisu w rejestrze: bajty UTF-8 złożone (XOR) z kluczem, w Base64. Tylko w tę stronę.</summary>
+    ''' <summary>Encodes text for the registry: its UTF-8 bytes XOR the key, in Base64. Encoding only.</summary>
     Public Function JK_Kr(Tekst As String, Koduj As Boolean, Klucz As String) As String
         If Not Koduj Then Throw New NotSupportedException("JK_Kr tylko koduje.")
         Dim K() As Byte = Text.Encoding.UTF8.GetBytes(If(Klucz = "", "JK", Klucz))
@@ -20,7 +20,7 @@ Public Module JK_Funkcje
         Return Convert.ToBase64String(B)
     End Function
 
-    ''' <summary>Kod ISO kraju UE podanego polską nazwą albo kodem; "" dla pustego i spoza UE.</summary>
+    ''' <summary>The ISO code of an EU country given by its Polish name or its code; "" for an empty or non-EU one.</summary>
     Public Function JK_Oddaj_Kraj_UE_ISO(Kraj As String) As String
         Kraj = (Kraj & "").Trim.ToUpper
         For Each Para As String In Kraje_UE.Split("|"c)
@@ -51,7 +51,7 @@ Public Module JK_Funkcje_Graficzne
         Blad
     End Enum
 
-    ''' <summary>Podpina MouseEnter i MouseLeave każdej kontrolki: pod myszą kursor jest rączką.</summary>
+    ''' <summary>Hooks MouseEnter and MouseLeave of every control, so the cursor is a hand over it.</summary>
     Public Sub JK_Dodaj_Handler_MouseEnter_Leave(Kontrolka As Control)
         For Each K As Control In Kontrolka.Controls
             AddHandler K.MouseEnter, Sub(s, e) CType(s, Control).Cursor = Cursors.Hand
@@ -63,7 +63,7 @@ Public Module JK_Funkcje_Graficzne
 End Module
 
 ''' <summary>
-''' Stan licencji. Program nie ma klucza licencji, więc działa jako wersja demonstracyjna.
+''' The licence state. No licence key exists, so the program runs as the demo version.
 ''' </summary>
 Public Module Module_JK_Licencja
 
@@ -75,7 +75,7 @@ End Module
 Namespace JK_Mapowania_FPL
 
     ''' <summary>
-    ''' Formy płatności z pliku Mapowania_FPL.txt obok programu, linie "kod_obcy=forma_Optimy".
+    ''' Payment forms from Mapowania_FPL.txt beside the program, one "foreign_code=Optima_form" pair a line.
     ''' </summary>
     Public Class Mapowania_FPL_Class
 
@@ -88,7 +88,7 @@ Namespace JK_Mapowania_FPL
             Next
         End Sub
 
-        ''' <summary>Nazwa formy płatności Optimy dla kodu z usługi; gdy żadna para go nie wymienia, sam kod.</summary>
+        ''' <summary>The Optima payment form's name for the service's code, or the code itself when no pair names it.</summary>
         Public Function Oddaj_FplOptima_By_FplObca(Kod As String) As String
             Return If(Mapa.ContainsKey(Kod & ""), Mapa(Kod & ""), Kod)
         End Function

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Połączenie z Optimą: lista firm, logowanie do wybranej i wylogowanie.
+''' The connection to Optima: its companies, logging into the chosen one and logging out.
 ''' </summary>
 Public Module JK_Module_Optima
 
@@ -14,8 +14,8 @@ Public Module JK_Module_Optima
     Private JK_OPT_Firmy As New List(Of String)
 
     ''' <summary>
-    ''' Ustala połączenie z Optimą: Tag formatki jest True, gdy Optima podała choć jedną firmę; inaczej
-    ''' zostaje False, a okno statusu mówi dlaczego.
+    ''' Sets up the connection to Optima. The form's Tag becomes True when Optima lists at least one
+    ''' company; otherwise it stays False and the status window says why.
     ''' </summary>
     Public Sub Ustal_Connection(Formatka As Form, Moduly As String, Opcja As Boolean)
         Formatka.Tag = False
@@ -31,14 +31,14 @@ Public Module JK_Module_Optima
         End Try
     End Sub
 
-    ''' <summary>Wypełnia ComboBox_Bazy_Wielofirmowosc formatki firmami Optimy ("nazwa;baza") i wybiera pierwszą.</summary>
+    ''' <summary>Fills the form's ComboBox_Bazy_Wielofirmowosc with Optima's companies ("name;database") and selects the first.</summary>
     Public Sub JK_OPT_Wielofirmowosc(Formatka As Form)
         Dim Combo As ComboBox = Formatka.Controls.Find("ComboBox_Bazy_Wielofirmowosc", True)(0)
         Combo.Items.AddRange(JK_OPT_Firmy.ToArray)
         If Combo.Items.Count > 0 Then Combo.SelectedIndex = 0
     End Sub
 
-    ''' <summary>Loguje do firmy wybranej w combo ("nazwa;baza") przez podaną aplikację Optimy i oddaje logowanie w Login.</summary>
+    ''' <summary>Logs into the company chosen in the combo ("name;database") through the given Optima application and hands the log-in back in Login.</summary>
     Public Function JK_CDN_Logowanie_OPT(Moduly As String, Combo As ComboBox, Aplikacja As CDNBase.Application, ByRef Login As CDNBase.Login, Opcja_1 As Boolean, Opcja_2 As Object, Opcja_3 As Boolean) As Boolean
         Try
             Login = Aplikacja.Login(Combo.Text.Split(";"c)(1))
@@ -59,14 +59,14 @@ Public Module JK_Module_Optima
 End Module
 
 ''' <summary>
-''' Polecenia SQL na bazie firmy.
+''' SQL commands on the company's database.
 ''' </summary>
 Public Module Module_JK_Tabele
 
     Public Connection_Baza As SqlClient.SqlConnection
     Public Tabela_WykonajPolecenie_Baza_Command As SqlClient.SqlCommand
 
-    ''' <summary>Dopisuje do tabeli STAT bazy firmy, który program i kiedy z niej korzystał.</summary>
+    ''' <summary>Adds to the STAT table of the company's database which program used it, and when.</summary>
     Public Sub Tabeal_STAT()
         With Tabela_WykonajPolecenie_Baza_Command
             .CommandText = "IF OBJECT_ID('dbo.STAT') IS NULL CREATE TABLE dbo.STAT (Program NVARCHAR(128), Data DATETIME); INSERT INTO dbo.STAT VALUES (@Program, GETDATE())"

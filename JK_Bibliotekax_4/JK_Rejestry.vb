@@ -1,8 +1,8 @@
 Imports Microsoft.Win32
 
 ''' <summary>
-''' Parametry programu: rejestrowane z wartością domyślną, trzymane w rejestrze bieżącego użytkownika
-''' pod kluczem programu.
+''' The program's parameters: registered with a default value and kept in the current user's registry
+''' under the program's key.
 ''' </summary>
 Public Module JK_Rejestry
 
@@ -10,7 +10,7 @@ Public Module JK_Rejestry
 
     Private ReadOnly Klucz As String = "Software\JK\" & Application.ProductName
 
-    ''' <summary>Wartość zapisana w rejestrze, a gdy jej nie ma, domyślna z rejestracji parametru.</summary>
+    ''' <summary>The value stored in the registry, or the registered default when none is stored.</summary>
     Public Function Rejestr_Odczytaj(Nazwa As String, Opcja As Boolean) As Object
         Using K As RegistryKey = Registry.CurrentUser.OpenSubKey(Klucz)
             If K IsNot Nothing AndAlso K.GetValue(Nazwa) IsNot Nothing Then Return K.GetValue(Nazwa)
@@ -32,7 +32,7 @@ Public Module JK_Rejestry
     Public Class Parametry_Dodatkowe
         Public ReadOnly Lista As New List(Of Parametr)
 
-        ''' <summary>Rejestruje parametr; Wartosci, gdy podane, to lista do wyboru w oknie parametrów.</summary>
+        ''' <summary>Registers a parameter. Wartosci, when given, is the list to choose from in the parameters window.</summary>
         Public Sub AddNew(Nazwa As String, Domyslna As String, Grupa As String, Wartosci() As String, Opis As String)
             Lista.RemoveAll(Function(p) p.Nazwa = Nazwa)
             Lista.Add(New Parametr With {.Nazwa = Nazwa, .Domyslna = Domyslna, .Grupa = Grupa, .Wartosci = Wartosci, .Opis = Opis})

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Struktury dokumentów przenoszonych między programami.
+''' The structures of documents passed between programs.
 ''' </summary>
 Public Module JK_Struktury
 
@@ -21,14 +21,14 @@ Public Module JK_Struktury
     End Class
 
     Public Class Podmiot
-        ' NIP i kraj NIP-u nigdy nie są Nothing: program je przycina.
+        ' The NIP and its country are never Nothing, because the program trims them.
         Public Nip As String = ""
         Public Nip_Kraj As String = ""
         Public PESEL, Kod, Nazwa1, Nazwa2, Nazwa3 As String
         Public Adres As New Adres_Class
         Public KontaBankowe As New List(Of String)
 
-        ''' <summary>NIP z przedrostkiem kraju, np. PL1234567890.</summary>
+        ''' <summary>The NIP with its country prefix, for example PL1234567890.</summary>
         Public ReadOnly Property Nip_Pelny As String
             Get
                 Return Nip_Kraj & Nip
@@ -40,8 +40,8 @@ Public Module JK_Struktury
         End Sub
 
         ''' <summary>
-        ''' Rozdziela NIP w postaci z usługi ("PL1234567890", "DE 123456789", "123-456-78-90") na
-        ''' przedrostek kraju (pusty, gdy go nie ma) i numer bez spacji i kresek.
+        ''' Splits a NIP as the service sends it ("PL1234567890", "DE 123456789", "123-456-78-90") into the
+        ''' country prefix, empty when there is none, and the number without spaces and dashes.
         ''' </summary>
         Public Sub NIP_rozbij_na_NIP_i_kraj(Tekst As String)
             Dim m As Match = Regex.Match((Tekst & "").Trim.ToUpper, "^([A-Z]{2})?(.*)$")
@@ -49,7 +49,7 @@ Public Module JK_Struktury
             Nip = Regex.Replace(m.Groups(2).Value, "[\s-]", "")
         End Sub
 
-        ''' <summary>Dzieli nazwę na granicach słów na Nazwa1, Nazwa2 i Nazwa3, każdą najwyżej po 50 znaków.</summary>
+        ''' <summary>Splits a name at word boundaries into Nazwa1, Nazwa2 and Nazwa3, 50 characters each at most.</summary>
         Public Sub Nazwa_rozbij_na_123(Nazwa As String)
             Dim Czesci(2) As String
             Dim i As Integer = 0
@@ -94,7 +94,7 @@ Public Module JK_Struktury
         End Sub
     End Class
 
-    ''' <summary>Dokumenty_VAT jest Nothing do pierwszego AddNew.</summary>
+    ''' <summary>Dokumenty_VAT is Nothing until the first AddNew.</summary>
     Public Structure Dokumenty_VAT_Class
         Public Dokumenty_VAT() As Dokument_VAT_Class
 

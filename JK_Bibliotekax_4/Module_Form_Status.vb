@@ -1,8 +1,8 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Okno statusu: lista komunikatów programu. Kod na początku komunikatu wybiera jego kolor i nie jest
-''' pokazywany (#C czerwony, #Z zielony, #P pomarańczowy, #S granatowy); "|" zaczyna nową linię.
+''' The status window lists the program's messages. A leading code picks a message's colour and is not
+''' shown (#C red, #Z green, #P orange, #S navy). "|" starts a new line.
 ''' </summary>
 Public Module Module_Form_Status
 
@@ -11,8 +11,8 @@ Public Module Module_Form_Status
     Private ReadOnly Kolory As New Dictionary(Of Char, Color) From {{"C"c, Color.Red}, {"Z"c, Color.Green}, {"P"c, Color.DarkOrange}, {"S"c, Color.Navy}}
 
     ''' <summary>
-    ''' Pokazuje okno statusu i dodaje do niego komunikat. Program podaje w pozostałych argumentach
-    ''' zawsze False, "", False, False; okno ich nie używa.
+    ''' Shows the status window and adds a message to it. The program always passes False, "", False,
+    ''' False in the other arguments, and the window does not use them.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(Opis As String, Opcja_1 As Boolean, Opcja_2 As String, Opcja_3 As Boolean, Opcja_4 As Boolean)
         If Form_Status_Formatka Is Nothing OrElse Form_Status_Formatka.IsDisposed Then Form_Status_Formatka = New Form_Status
@@ -36,7 +36,7 @@ Public Module Module_Form_Status
         If Form_Status_Formatka IsNot Nothing Then Form_Status_Formatka.Lista.Items.Clear()
     End Sub
 
-    ''' <summary>Komunikat o wyjątku: tekst z treścią wyjątku, w kolorze, który daje tło.</summary>
+    ''' <summary>Reports an exception: the text with the exception's message, in the colour that the background gives.</summary>
     Public Sub _Bledy_Obsluga_Komunikatow_Catch(Opis As String, ex As Exception, Tlo As JK_Funkcje_Graficzne._Tlo, Ikona As JK_Funkcje_Graficzne._Ikona)
         Form_Status_Dodaj_Opis(If(Tlo = JK_Funkcje_Graficzne._Tlo.Czerwony, "#C", "") & Regex.Replace(Opis, "^#[CZPS]", "") & " " & ex.Message, False, "", False, False)
     End Sub

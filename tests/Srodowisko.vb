@@ -7,9 +7,9 @@ Imports JK_Bibliotekax_4
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Program tak, jak go uruchamia użytkownik: Optima (zastępca) na kopii danych startowych w folderze
-''' testu, wFlow (zastępca) na wolnym porcie z dokumentami testu, parametry wskazujące na niego i
-''' pokazana domyślna instancja Form1.
+''' The program as a user runs it: the Optima stand-in on a copy of the seed data in the test's folder,
+''' the wFlow stand-in on a free port with the test's documents, the parameters pointing at it, and
+''' Form1's default instance shown.
 ''' </summary>
 Public Class Srodowisko
     Implements IDisposable
@@ -39,7 +39,7 @@ Public Class Srodowisko
         Uruchom_Program()
     End Sub
 
-    ''' <summary>Nowa domyślna instancja Form1, pokazana, jak przy starcie programu.</summary>
+    ''' <summary>A new default instance of Form1, shown as at the program's start.</summary>
     Public Sub Uruchom_Program()
         My.Forms.Form1 = Nothing
         Form_Status_Formatka = Nothing
@@ -47,7 +47,7 @@ Public Class Srodowisko
         Forma.Show()
     End Sub
 
-    ''' <summary>Import z okna: daty (domyślnie grudzień 2026) i przycisk "Rozpocznij import".</summary>
+    ''' <summary>An import from the window: the dates (December 2026 by default), then "Rozpocznij import".</summary>
     Public Sub Importuj(Optional Od As Date = #12/1/2026#, Optional Do_ As Date = #12/31/2026#)
         Forma.DTP_Od.Value = Od
         Forma.DTP_Do.Value = Do_
@@ -58,18 +58,18 @@ Public Class Srodowisko
         Return String.Join(vbLf, Form_Status_Formatka.Lista.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
     End Function
 
-    ''' <summary>Zapisy VAT w pliku firmy.</summary>
+    ''' <summary>The VAT records in the company's file.</summary>
     Public Function Zapisy(Optional Baza As String = "DEMO") As List(Of XElement)
         Return XDocument.Load(Path.Combine(Folder, Baza & ".xml")).Root.Element("RejestryVat").Elements("VAT").ToList
     End Function
 
-    ''' <summary>Potwierdzenia, które wFlow (zastępca) wypisał na konsoli; kończy go.</summary>
+    ''' <summary>The confirmations that the wFlow stand-in printed on its console; stops it.</summary>
     Public Function Potwierdzenia() As String()
         Wflow.Kill()
         Return Wflow.StandardOutput.ReadToEnd.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
-    ''' <summary>Dokument wFlow (JSON) z jedną stawką 23%; Reszta dopisuje albo nadpisuje pola.</summary>
+    ''' <summary>A wFlow document (JSON) with one 23% rate line; Reszta adds or overrides fields.</summary>
     Public Shared Function Dokument(Id As String, NIP As String, Optional Reszta As String = "") As String
         Return "{""id"":""" & Id & """,""type"":{""kind"":""IncomingInvoice""},""invoiceType"":""TaxInvoice"",""flowStatus"":""SendToERPWaiting"",""number"":""FZ/" & Id & """,""issueDate"":""2026-12-02"",""partnerVAT"":""" & NIP & """,""partnerName"":""Kontrahent " & Id & """,""payment"":{""paymentMethod"":{""code"":""transfer""}},""vaTs"":[{""rate"":23,""type"":""Standard"",""base"":10.00,""tax"":2.30}]" & Reszta & "}"
     End Function

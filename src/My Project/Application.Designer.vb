@@ -1,8 +1,6 @@
 '------------------------------------------------------------------------------
-' Start programu (aplikacja Windows Forms Visual Basic): formatką główną jest domyślna instancja Form1.
+' The program's start (a Visual Basic Windows Forms application): the main form is Form1's default instance.
 '------------------------------------------------------------------------------
-Option Strict On
-Option Explicit On
 
 Namespace My
 

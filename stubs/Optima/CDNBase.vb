@@ -1,13 +1,13 @@
-' Zastępca programu Optima, którego na tych maszynach nie ma: typy COM CDNBase, CDNHeal i CDNRVAT,
-' tylko te składowe, których używa program. Dane każdej firmy leżą w jednym pliku XML (<baza>.xml)
-' w folderze, który wskazuje zmienna środowiskowa OPTIMA_DANE.
+' A stand-in for the Optima ERP, which these machines lack: the COM types CDNBase, CDNHeal and CDNRVAT,
+' only the members that the program calls. Each company's data is one XML file (<database>.xml) in the
+' folder that the environment variable OPTIMA_DANE names.
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports System.Xml.Serialization
 
 Namespace CDNBase
 
-    ''' <summary>Dane jednej firmy, tak jak leżą w jej pliku.</summary>
+    ''' <summary>One company's data, as its file holds it.</summary>
     Public Class Firma
         Public Nazwa As String = ""
         Public Kontrahenci As New List(Of CDNHeal.Kontrahent)
@@ -24,7 +24,7 @@ Namespace CDNBase
             End Get
         End Property
 
-        ''' <summary>Firmy z folderu danych jako "nazwa;baza"; baza to nazwa pliku bez rozszerzenia.</summary>
+        ''' <summary>The companies of the data folder as "name;database", the database being the file name without extension.</summary>
         Public Function Firmy() As List(Of String)
             Return Directory.GetFiles(Folder, "*.xml").OrderBy(Function(p) p).Select(Function(p) New Login(p).Wczytaj().Nazwa & ";" & Path.GetFileNameWithoutExtension(p)).ToList()
         End Function
@@ -62,8 +62,8 @@ Namespace CDNBase
     End Class
 
     ''' <summary>
-    ''' Obiekty pobrane z sesji albo w niej dodane trafiają do pliku firmy dopiero przez jej Save.
-    ''' Item czyta zawsze bieżący plik, więc widzi to, co zapisały inne sesje.
+    ''' Objects taken from a session or added in it reach the company's file only through its Save.
+    ''' Item always reads the current file, so it sees what other sessions saved.
     ''' </summary>
     Public Class AdoSession
         Friend ReadOnly Login As Login
@@ -88,7 +88,7 @@ Namespace CDNBase
             Obiekty.Add((O, Lista))
         End Sub
 
-        ''' <summary>Nowe obiekty dostają kolejne ID; pobrane zastępują w pliku swój zapis o tym samym ID.</summary>
+        ''' <summary>New objects get the next ID; taken ones replace the record with the same ID in the file.</summary>
         Public Sub Save()
             Dim F As Firma = Login.Wczytaj()
             For Each z In Obiekty
@@ -110,7 +110,7 @@ Namespace CDNBase
             Me.Lista = Lista
         End Sub
 
-        ''' <summary>Pierwszy obiekt spełniający filtr; gdy go nie ma, wyjątek.</summary>
+        ''' <summary>The first object that matches the filter; an exception when there is none.</summary>
         Public Function Item(Filtr As String) As T
             Dim O As T = Lista(Sesja.Login.Wczytaj()).Cast(Of T).FirstOrDefault(Function(x) x.Pasuje(Filtr))
             If O Is Nothing Then Throw New KeyNotFoundException("Nie znaleziono obiektu: " & Filtr)
@@ -129,10 +129,10 @@ Namespace CDNBase
         Public Property ID As Integer
         Friend Sesja As AdoSession
 
-        ''' <summary>Wartość kolumny, po której filtruje Item.</summary>
+        ''' <summary>The value of a column that Item filters by.</summary>
         Protected MustOverride Function Pole(Kolumna As String) As Object
 
-        ''' <summary>Warunki "kolumna = 'tekst'" albo "kolumna = liczba" złączone przez and; '' to apostrof.</summary>
+        ''' <summary>Conditions "column = 'text'" or "column = number" joined by and; '' is a quote.</summary>
         Friend Function Pasuje(Filtr As String) As Boolean
             For Each m As Match In Regex.Matches(Filtr, "(\w+)\s*=\s*(?:'((?:[^']|'')*)'|(-?\d+))")
                 Dim Wartosc As String = If(m.Groups(2).Success, m.Groups(2).Value.Replace("''", "'"), m.Groups(3).Value)

@@ -1,4 +1,4 @@
-' Zastępca programu Optima: kontrahenci, formy płatności i waluty (CDNHeal), tylko składowe, których używa program.
+' A stand-in for the Optima ERP: counterparties, payment forms and currencies (CDNHeal), only the members that the program calls.
 Imports System.Text.RegularExpressions
 Imports System.Xml.Serialization
 
@@ -14,14 +14,14 @@ Namespace CDNHeal
         Public Pesel, Nazwa1, Nazwa2, Nazwa3 As String
         Public Adres As New Adres
 
-        ''' <summary>NIP bez przedrostka kraju, tak jak go trzyma NumerNIP.</summary>
+        ''' <summary>The NIP without its country prefix, as NumerNIP holds it.</summary>
         Public ReadOnly Property Nip As String
             Get
                 Return NumerNIP.NipE
             End Get
         End Property
 
-        ''' <summary>NIP z przedrostkiem kraju; zapisany wprost trafia cały do NumerNIP, bez kraju.</summary>
+        ''' <summary>The NIP with its country prefix. Set directly, it goes whole into NumerNIP, with no country.</summary>
         <XmlIgnore> Public Property NipE As String
             Get
                 Return NumerNIP.NIPKraj & NumerNIP.NipE
@@ -47,7 +47,7 @@ Namespace CDNHeal
         Public NIPKraj As String = ""
         Public NipE As String = ""
 
-        ''' <summary>0 dla polskiego NIP-u (bez kraju albo PL) bez dziesięciu cyfr lub ze złą cyfrą kontrolną, inaczej 1.</summary>
+        ''' <summary>0 for a Polish NIP (no country or PL) that is not ten digits or has a wrong check digit, else 1.</summary>
         Public Function SprawdzNIP(Kraj As String, Nip As String) As Integer
             If (Kraj & "").Trim <> "" AndAlso Kraj.Trim.ToUpper <> "PL" Then Return 1
             If Not Regex.IsMatch(Nip & "", "^\d{10}$") Then Return 0

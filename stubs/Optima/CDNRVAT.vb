@@ -1,4 +1,4 @@
-' Zastępca programu Optima: zapisy rejestru VAT (CDNRVAT), tylko składowe, których używa program.
+' A stand-in for the Optima ERP: VAT register records (CDNRVAT), only the members that the program calls.
 Imports System.Xml.Serialization
 
 Namespace CDNRVAT
@@ -14,7 +14,7 @@ Namespace CDNRVAT
         Public KodyJPK As New List(Of String)
         Public Elementy As New Elementy
 
-        ''' <summary>Nazwy, NIP i adres kontrahenta przechodzą na zapis.</summary>
+        ''' <summary>The counterparty's names, NIP and address go onto the record.</summary>
         <XmlIgnore> Public WriteOnly Property Podmiot As CDNHeal.Kontrahent
             Set(K As CDNHeal.Kontrahent)
                 Nazwa1 = K.Nazwa1 : Nazwa2 = K.Nazwa2 : Nazwa3 = K.Nazwa3 : NipE = K.NipE
@@ -22,7 +22,7 @@ Namespace CDNRVAT
             End Set
         End Property
 
-        ''' <summary>Zastępca nie zna kursów walut: kwoty zostają w walucie dokumentu.</summary>
+        ''' <summary>The stand-in keeps no exchange rates, so the amounts stay in the document's currency.</summary>
         Public Sub PrzeliczPoZmianieWaluty(Pole As String)
         End Sub
 
@@ -30,7 +30,7 @@ Namespace CDNRVAT
             KodyJPK.Add(Kod)
         End Sub
 
-        ''' <summary>Numery zapisanych zapisów o tym samym numerze, typie rejestru i kontrahencie; "" gdy ich nie ma.</summary>
+        ''' <summary>The saved records with the same number, register type and counterparty; "" when there are none.</summary>
         Public Function SprawdzDuplikatVATEx(Opcje As Integer) As String
             Return String.Join(", ", Sesja.Login.Wczytaj().RejestryVat.Where(Function(v) v.ID <> ID And v.Dokument = Dokument And v.Typ = Typ And v.PodID = PodID).Select(Function(v) v.Rejestr & " " & v.Dokument))
         End Function

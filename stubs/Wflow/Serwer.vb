@@ -1,6 +1,6 @@
-' Zastępca usługi wFlow, której te maszyny nie widzą: serwer HTTP na 127.0.0.1 obsługujący żądania
-' programu (token, lista dokumentów, dokument, potwierdzenie eksportu) na dokumentach z pliku danych.
-' Uruchomienie: WflowStub.exe <port> <plik danych .json>. Plik nie jest zapisywany: zmiany żyją w pamięci.
+' A stand-in for the wFlow web service, which these machines cannot reach: an HTTP server on 127.0.0.1
+' serving the program's requests (token, document list, document, export confirmation) on the documents
+' of a data file. Run: WflowStub.exe <port> <data file .json>. The file is not written; changes stay in memory.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -17,7 +17,7 @@ Module Serwer
         Using Czytnik As New JsonTextReader(File.OpenText(Argumenty(1))) With {.DateParseHandling = DateParseHandling.None}
             Dane = JObject.Load(Czytnik)
         End Using
-        ' Własny odbiór HTTP zamiast HttpListener, który odrzuca PUT bez Content-Length, a taki wysyła program.
+        ' Plain HTTP over TCP, because HttpListener refuses a PUT without Content-Length, which the program sends.
         Dim Listener As New TcpListener(IPAddress.Loopback, CInt(Argumenty(0)))
         Listener.Start()
         Console.OutputEncoding = New Text.UTF8Encoding(False)
@@ -53,7 +53,7 @@ Module Serwer
         Strumien.Write(Text.Encoding.ASCII.GetBytes(Tekst), 0, Tekst.Length)
     End Sub
 
-    ''' <summary>Pary "nazwa=wartość" złączone przez &amp;, jak w zapytaniu adresu i w formularzu.</summary>
+    ''' <summary>"name=value" pairs joined by &amp;, as in a query string and a form body.</summary>
     Private Function Pary(Tekst As String) As Dictionary(Of String, String)
         Return Tekst.TrimStart("?"c).Split({"&"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(p) p.Split({"="c}, 2)).ToDictionary(Function(p) WebUtility.UrlDecode(p(0)), Function(p) WebUtility.UrlDecode(p.Last))
     End Function
@@ -71,7 +71,7 @@ Module Serwer
             Return New JObject From {{"error", "invalid_client"}}.ToString
         End If
 
-        ' /api/{organizacja}/documents[/{id}[/task/Export/processed]]
+        ' /api/{organisation}/documents[/{id}[/task/Export/processed]]
         Status = 401
         If Not Naglowki.ContainsKey("Authorization") OrElse Not Tokeny.Contains(Naglowki("Authorization").Replace("Bearer ", "")) Then Return ""
         Status = 404
@@ -96,7 +96,7 @@ Module Serwer
         Return ""
     End Function
 
-    ''' <summary>Warunki zapytania, np. issueDate >= "2024-01-01" And issueDate &lt;= "2024-01-31", porównywane jako tekst.</summary>
+    ''' <summary>The query's conditions, such as issueDate >= "2024-01-01" And issueDate &lt;= "2024-01-31", compared as text.</summary>
     Private Function Spelnia(D As JToken, Zapytanie As String) As Boolean
         For Each m As Match In Regex.Matches(Zapytanie & "", "(\w+)\s*(>=|<=|=|>|<)\s*""([^""]*)""")
             Dim c As Integer = String.CompareOrdinal(CStr(D(m.Groups(1).Value)), m.Groups(3).Value)
