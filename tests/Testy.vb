@@ -47,7 +47,7 @@ Public Class Testy
 
     <Fact>
     Sub Parametry_zmienione_w_oknie_dzialaja_takze_po_ponownym_starcie()
-        Using S As New Srodowisko({Srodowisko.Dokument("1", "PL5260250274")})
+        Using S As New Srodowisko({Srodowisko.Dokument("1", "PL5260250274", ",""payment"":{""paymentMethod"":{""code"":""cash""}}")})
             S.Forma._Form_Opcje.Show()
             Dim Wartosc = Function(Nazwa As String) S.Forma._Form_Opcje.DGV.Rows.Cast(Of DataGridViewRow).Single(Function(r) r.Cells(1).Value = Nazwa).Cells(2)
             Assert.Equal("org", Wartosc("Organizacja").Value)
@@ -59,7 +59,7 @@ Public Class Testy
             S.Importuj()
 
             Dim Zapis = S.Zapisy().Single
-            Assert.Null(Zapis.Element("FormaPlatnosci"))
+            Assert.Equal("przelew", Zapis.Element("FormaPlatnosci").Element("Nazwa").Value)
             Assert.Equal("MR_UZ", Zapis.Element("KodyJPK").Value)
         End Using
     End Sub

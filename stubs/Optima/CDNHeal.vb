@@ -13,6 +13,7 @@ Namespace CDNHeal
         Public Finalny, Export As Integer
         Public Pesel, Nazwa1, Nazwa2, Nazwa3 As String
         Public Adres As New Adres
+        Public FormaPlatnosci As FormaPlatnosci
 
         ''' <summary>The NIP without its country prefix, as NumerNIP holds it.</summary>
         Public ReadOnly Property Nip As String

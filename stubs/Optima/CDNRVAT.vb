@@ -14,11 +14,12 @@ Namespace CDNRVAT
         Public KodyJPK As New List(Of String)
         Public Elementy As New Elementy
 
-        ''' <summary>The counterparty's names, NIP and address go onto the record.</summary>
+        ''' <summary>The counterparty's names, NIP, address and payment form go onto the record.</summary>
         <XmlIgnore> Public WriteOnly Property Podmiot As CDNHeal.Kontrahent
             Set(K As CDNHeal.Kontrahent)
                 Nazwa1 = K.Nazwa1 : Nazwa2 = K.Nazwa2 : Nazwa3 = K.Nazwa3 : NipE = K.NipE
                 Ulica = K.Adres.Ulica : KodPocztowy = K.Adres.KodPocztowyZKreska : Miasto = K.Adres.Miasto
+                FormaPlatnosci = K.FormaPlatnosci
             End Set
         End Property
 
