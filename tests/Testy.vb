@@ -21,7 +21,7 @@ Public Class Testy
     Sub Import_zapisuje_dokumenty_w_rejestrach_i_potwierdza_je_w_wFlow()
         Using S As New Srodowisko({
             Srodowisko.Dokument("1", "PL5260250274", ",""currency"":""EUR"",""dueDate"":""2026-12-20"",""vaTs"":[{""rate"":23,""type"":""Standard"",""base"":1234.56,""tax"":283.95},{""rate"":8,""type"":""FirstReduced"",""base"":100,""tax"":8}]"),
-            Srodowisko.Dokument("2", "DE 123456789", ",""type"":{""kind"":""OutgoingInvoice""},""payment"":{""paymentMethod"":{""code"":""gotówka""}},""vaTs"":[{""rate"":0,""type"":""Exempt"",""base"":50,""tax"":0}]"),
+            Srodowisko.Dokument("2", "DE 123456789", ",""type"":{""kind"":""OutgoingInvoice""},""currency"":""PLN"",""payment"":{""paymentMethod"":{""code"":""gotówka""}},""vaTs"":[{""rate"":0,""type"":""Exempt"",""base"":50,""tax"":0}]"),
             Srodowisko.Dokument("3", "PL5260250274", ",""flowStatus"":""SentToERP"""),
             Srodowisko.Dokument("4", "PL5260250274", ",""invoiceType"":""ProformaInvoice""")})
             S.Importuj()
@@ -40,6 +40,8 @@ Public Class Testy
             Assert.Equal("gotówka", Sprzedaz.Element("FormaPlatnosci").Element("Nazwa").Value)
             Assert.Equal(CInt(StawkaVAT_Flaga_Enum.Zwolniona).ToString, Sprzedaz.Descendants("Flaga").Single.Value)
             Assert.Equal("DE123456789", Sprzedaz.Element("NipE").Value)
+            Assert.Null(Sprzedaz.Element("Waluta"))
+            Assert.Contains(Sprzedaz.Document.Descendants("Kontrahent"), Function(k) k.Element("ID").Value = Sprzedaz.Element("PodID").Value And k.Element("Akronim").Value = "DE123456789")
             Assert.Contains("Wczytano dane z API (dokumentów: 2).", S.Status())
             Assert.Equal({"Potwierdzenie FZ/1 (1): success=true, message=Wyslano do Optimy, VaN_ID=1", "Potwierdzenie FZ/2 (2): success=true, message=Wyslano do Optimy, VaN_ID=2"}, S.Potwierdzenia())
         End Using
