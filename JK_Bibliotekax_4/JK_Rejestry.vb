@@ -13,7 +13,8 @@ Public Module JK_Rejestry
     ''' <summary>The value stored in the registry, or the registered default when none is stored.</summary>
     Public Function Rejestr_Odczytaj(Nazwa As String, Opcja As Boolean) As Object
         Using K As RegistryKey = Registry.CurrentUser.OpenSubKey(Klucz)
-            If K IsNot Nothing AndAlso K.GetValue(Nazwa) IsNot Nothing Then Return K.GetValue(Nazwa)
+            Dim Wartosc As Object = K?.GetValue(Nazwa)
+            If Wartosc IsNot Nothing Then Return Wartosc
         End Using
         Return If(MyApp_Par_Dodatkowe.Lista.FirstOrDefault(Function(p) p.Nazwa = Nazwa)?.Domyslna, "")
     End Function
