@@ -450,14 +450,19 @@ Public Class Form1
                 Knt.Adres.KodPocztowyZKreska = Podmiot.Adres.KodPocztowy
                 Knt.Adres.Miasto = Podmiot.Adres.Miasto
                 Knt.Adres.Kraj = Podmiot.Adres.Kraj
-                sesja_KNT.Save()
-                JK_Redukuj_Pamiec()
+                ' After a failed NIP check Knt is the existing record with ID 1. It carries the
+                ' document's data to the VAT record only and is not saved, as in
+                ' Uzyj_KNT_Nieokreslony_New.
+                If Sprawdzac Then
+                    sesja_KNT.Save()
+                    JK_Redukuj_Pamiec()
 
-                Form_Status_Dodaj_Opis("#ZDodano kontrahenta: " & Podmiot.Nazwa1 & " , NIP: " & IIf(Podmiot.Nip_Kraj <> "PL", Podmiot.Nip_Kraj, "") & Podmiot.Nip, False, "", False, False)
-                ' The saved counterparty is reloaded by acronym in the document's session
-                ' JK_OPT_Sesja, the same session as the VAT record. This needs JK_OPT_Sesja to be
-                ' created before this function is called.
-                Knt = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Replace(Knt.Akronim, "'", "''") & "'")
+                    Form_Status_Dodaj_Opis("#ZDodano kontrahenta: " & Podmiot.Nazwa1 & " , NIP: " & IIf(Podmiot.Nip_Kraj <> "PL", Podmiot.Nip_Kraj, "") & Podmiot.Nip, False, "", False, False)
+                    ' The saved counterparty is reloaded by acronym in the document's session
+                    ' JK_OPT_Sesja, the same session as the VAT record. This needs JK_OPT_Sesja to be
+                    ' created before this function is called.
+                    Knt = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Replace(Knt.Akronim, "'", "''") & "'")
+                End If
 
 
             Catch ex As Exception

@@ -52,8 +52,9 @@ Module Module_Wflow
             Return
         End If
         ' A successful token response carries several fields, access_token among them. A body with
-        ' a single field is treated as an error and its name and text are shown.
-        If x.ChildNodes.Count = 1 Then
+        ' a single field, or with an error field, is treated as an error and its first field's name
+        ' and text are shown.
+        If x.ChildNodes.Count = 1 OrElse x("error") IsNot Nothing Then
             Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd pobierania tokenu! " & x.ChildNodes(0).Name & " --> " & x.ChildNodes(0).InnerText, False, "", False, False)
             Module_Form_Status.Form_Status_Dodaj_Opis("Koniec wczytywania danych z API..", False, "", False, False)
             oo()
@@ -69,11 +70,15 @@ Module Module_Wflow
 
         ' Only page 0 is requested, so at most 10000 documents in the date range are seen.
         Dim _Doc_JSON As String = Get_Documents(Form1.DTP_Od.Value, Form1.DTP_Do.Value, 10000)
+        ' Get_Documents reports a failed request and returns an empty string, so the import ends here.
+        If _Doc_JSON = "" Then
+            Module_Form_Status.Form_Status_Dodaj_Opis("Koniec wczytywania danych z API..", False, "", False, False)
+            Return
+        End If
 
         Dim _documents As New List(Of Dokumenty_Class.Dokument_Class)
         ' DeserializeXmlNode needs a single root property, so the response is wrapped as the value
-        ' of "root". An empty string from a failed request leaves no value after "root", and the
-        ' deserializer throws here.
+        ' of "root".
         _Doc_JSON = "{ ""root"": " + _Doc_JSON + " } "
 
         Dim doc As Xml.XmlDocument = JsonConvert.DeserializeXmlNode(_Doc_JSON)
@@ -122,6 +127,8 @@ Module Module_Wflow
             If n.invoiceType.ToUpper = "TaxInvoice".ToUpper And (n.flowStatus.ToUpper = "SendToERPWaiting".ToUpper Or (n.flowStatus.ToUpper = "SentToERP".ToUpper And Form1.CheckBox1.Checked = True)) Then
                 Dim _jsontext As String = ""
                 _jsontext = Get_Document(n.id)
+                ' Get_Document reports a failed request and returns an empty string; that document is skipped.
+                If _jsontext = "" Then Continue For
                 _jsontext = "{ ""root"": " + _jsontext + " } "
 
                 Dim doc2 As Xml.XmlDocument = JsonConvert.DeserializeXmlNode(_jsontext)
@@ -259,7 +266,7 @@ Module Module_Wflow
             {"scope", "uccl_common_api"}})
 
             ' Blocks until the response arrives. The status code is not checked, so an error body
-            ' is parsed the same way and recognised in Importuj_Dane by its field count.
+            ' is parsed the same way and recognised in Importuj_Dane by its fields.
             Dim resp As Task(Of HttpResponseMessage) = httpClient.SendAsync(request)
             resp.Wait()
 

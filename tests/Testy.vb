@@ -75,7 +75,9 @@ Public Class Testy
             S.Importuj(#11/1/2026#)
 
             Assert.Equal({"1|Kontrahent 1|", "1|Kontrahent 2|PL7770000005"}, S.Zapisy().Select(Function(z) z.Element("PodID").Value & "|" & z.Element("Nazwa1").Value & "|" & z.Element("NipE").Value))
-            Assert.Equal(2, S.Zapisy().First.Document.Descendants("Kontrahent").Count)
+            Dim Kontrahenci = S.Zapisy().First.Document.Descendants("Kontrahent")
+            Assert.Equal(2, Kontrahenci.Count)
+            Assert.Equal("!NIEOKREŚLONY!", Kontrahenci.First.Element("Nazwa1").Value)
         End Using
     End Sub
 
@@ -93,7 +95,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Sub Odrzucony_token_albo_brak_dokumentow_niczego_nie_importuje()
+    Sub Odrzucony_token_bledna_organizacja_albo_brak_dokumentow_niczego_nie_importuje()
         Using S As New Srodowisko({Srodowisko.Dokument("1", "PL5260250274")})
             S.Importuj()
             S.Forma.CheckBox1.Checked = True
@@ -101,6 +103,10 @@ Public Class Testy
             S.Importuj()
             Assert.Contains("Błąd pobierania tokenu! error --> invalid_client", S.Status())
             Rejestr_Zapisz("ClientID_Secret", "sekret", False)
+            Rejestr_Zapisz("Organizacja", "inna", False)
+            S.Importuj(#11/1/2026#)
+            Assert.Contains("Błąd pobierania listy dokumentów", S.Status())
+            Rejestr_Zapisz("Organizacja", "org", False)
             S.Importuj(#1/1/2026#, #1/31/2026#)
             Assert.Contains("Brak dokumentów do wczytania z API.", S.Status())
 
