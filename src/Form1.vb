@@ -127,7 +127,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
+    Private Sub ComboBox_Bazy_Wielofirmowosc_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
         ' The import button and database switch only work when _Licencja_WersjaNr is above 1.
         If _Licencja_WersjaNr > 1 Then
             Button_Zapisz.Enabled = True
