@@ -256,8 +256,7 @@ Public Class Form1
                         ' Currency is set only when it is non-empty and not PLN. Both currency
                         ' fields get the same currency before the recalculation is called.
                         If Not IsNothing(Don.Waluta) AndAlso (Don.Waluta.Trim <> "" And Don.Waluta.Trim.ToUpper <> "PLN") Then
-                            Dim Wal As CDNHeal.Waluta
-                            Wal = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Symbol='" & Replace(Don.Waluta.Trim.ToUpper, "'", "''") & "'")
+                            Dim Wal As CDNHeal.Waluta = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Symbol='" & Replace(Don.Waluta.Trim.ToUpper, "'", "''") & "'")
                             Vat.Waluta = Wal
                             Vat.WalutaDoVAT = Wal
                             Vat.PrzeliczPoZmianieWaluty("Waluta")
@@ -371,8 +370,7 @@ Public Class Form1
     ''' </summary>
     Public Function Dodaj_KNT_New(ByVal Podmiot As JK_Struktury.Podmiot) As CDNHeal.Kontrahent
 
-        Dim Knt As CDNHeal.Kontrahent
-        Knt = New CDNHeal.Kontrahent
+        Dim Knt As New CDNHeal.Kontrahent
 
         If RadioButton_Nieokreslony.Checked Then
             Form_Status_Dodaj_Opis("#PUżyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)

@@ -111,7 +111,6 @@ Module Module_Wflow
 
                         ' Fields not listed above are ignored.
                         Case Else
-                            Dim x1 = n_cld.Name.ToUpper
                             oo()
                     End Select
                 Next
@@ -125,8 +124,7 @@ Module Module_Wflow
             ' flowStatus. Documents waiting for export are always taken, and already exported ones
             ' only when CheckBox1 is ticked.
             If n.invoiceType.ToUpper = "TaxInvoice".ToUpper And (n.flowStatus.ToUpper = "SendToERPWaiting".ToUpper Or (n.flowStatus.ToUpper = "SentToERP".ToUpper And Form1.CheckBox1.Checked = True)) Then
-                Dim _jsontext As String = ""
-                _jsontext = Get_Document(n.id)
+                Dim _jsontext As String = Get_Document(n.id)
                 ' Get_Document reports a failed request and returns an empty string; that document is skipped.
                 If _jsontext = "" Then Continue For
                 _jsontext = "{ ""root"": " + _jsontext + " } "
@@ -273,9 +271,7 @@ Module Module_Wflow
 
             Dim result As HttpResponseMessage = resp.Result
 
-            Dim _jsontext As String
-
-            _jsontext = result.Content.ReadAsStringAsync().Result.ToString
+            Dim _jsontext As String = result.Content.ReadAsStringAsync().Result
 
             Dim doc As Xml.XmlDocument = JsonConvert.DeserializeXmlNode("{ ""root"": " + _jsontext + " } ")
 
@@ -341,7 +337,7 @@ Module Module_Wflow
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
 
-            Dim request As HttpWebRequest = HttpWebRequest.Create(Rejestr_Odczytaj("Adres_API", False).ToString.Trim & _Firma & "/documents/" & _documentId & "")
+            Dim request As HttpWebRequest = HttpWebRequest.Create(Rejestr_Odczytaj("Adres_API", False).ToString.Trim & _Firma & "/documents/" & _documentId)
 
 
             request.Method = "Get"
